@@ -79,7 +79,7 @@ Public Class Telescope
     ''' Equals 1/240 degree, or 15 arcseconds, per second. MoveAxis divides by it to express
     ''' rates as multiples, and it is the starting GuideRate.
     ''' </summary>
-    Private Sid_Deg_Sec As Double = 0.004166666665 ' Sidereal rate in degrees per second
+    Friend Shared Sid_Deg_Sec As Double = 0.004166666665 ' Sidereal rate in degrees per second
     Private IsSlewing As Boolean = False
 
     'Used for Ethernet to serial transmission
