@@ -50,6 +50,11 @@ Module Helpers
         Return driver
     End Function
 
+    ''' <summary>Waits for a reply, so the mount has carried out every command sent before.</summary>
+    Sub Settle(driver As ITelescopeV3)
+        Dim unused As PierSide = driver.SideOfPier
+    End Sub
+
     ''' <summary>Runs action on the open form of type T once a modal loop shows it.</summary>
     Sub WhenShown(Of T As Form)(action As Action(Of T))
         Dim timer As New Timer With {.Interval = 100}

@@ -167,7 +167,7 @@ Public Class Mount
     End Function
 
     Private Shared Function Opposite(direction As String) As String
-        Return "wens".Substring("ewns".IndexOf(direction), 1)
+        Return "wesn".Substring("ewns".IndexOf(direction), 1)
     End Function
 
     Private Shared Function Radians(value As Double) As Double
