@@ -55,16 +55,29 @@ Module Helpers
         Dim unused As PierSide = driver.SideOfPier
     End Sub
 
-    ''' <summary>Runs action on the open form of type T once a modal loop shows it.</summary>
-    Sub WhenShown(Of T As Form)(action As Action(Of T))
+    ''' <summary>Runs action on the open form of type T (with that title, if given) once a modal loop shows it.</summary>
+    Sub WhenShown(Of T As Form)(action As Action(Of T), Optional title As String = Nothing)
         Dim timer As New Timer With {.Interval = 100}
         AddHandler timer.Tick,
             Sub()
-                Dim shown As T = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible)
+                Dim shown As T = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible And (title Is Nothing OrElse f.Text = title))
                 If shown Is Nothing Then Return
                 timer.Dispose()
                 action(shown)
             End Sub
         timer.Start()
     End Sub
+
+    Sub Click(form As Form, name As String)
+        CType(form.Controls(name), Button).PerformClick()
+    End Sub
+
+    ''' <summary>Waits up to three seconds for the mount to carry out the commands sent to it.</summary>
+    Function WaitFor(condition As Func(Of Boolean)) As Boolean
+        For i As Integer = 1 To 150
+            If condition() Then Return True
+            Threading.Thread.Sleep(20)
+        Next
+        Return False
+    End Function
 End Module

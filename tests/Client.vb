@@ -1,0 +1,150 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports ASCOM.AP_Mini
+Imports ASCOM.AP_Mini_v2
+Imports Xunit
+
+''' <summary>The client's jobs through Form1 itself, with the driver registered and a mount stand-in running.</summary>
+Public Class ClientJobs
+    Implements IDisposable
+
+    Private Const Chooser As String = "ASCOM Telescope Chooser"
+    Private Const Sid As Double = 0.004166666665
+    Private ReadOnly DriverDll As String = GetType(Telescope).Assembly.Location
+    Private ReadOnly mount As Mount = StartMount("XPort")
+    Private ReadOnly form As New Form1()
+
+    Public Sub New()
+        Regasm.Main({DriverDll})
+        form.Show()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        form.Close()
+    End Sub
+
+    Private ReadOnly Property Log As String
+        Get
+            Return form.Controls("RichTextBoxCmds").Text
+        End Get
+    End Property
+
+    Private Sub ChooseAndConnect()
+        WhenShown(Of Form)(Sub(dialog) dialog.AcceptButton.PerformClick(), Chooser)
+        Click(form, "buttonChoose")
+        Click(form, "buttonConnect")
+    End Sub
+
+    ''' <summary>The drivers the Chooser lists, as ProgID=description; Cancel closes it.</summary>
+    Private Function ChooserList() As String()
+        Dim listed As String() = Nothing
+        WhenShown(Of Form)(
+            Sub(dialog)
+                listed = dialog.Controls.OfType(Of ComboBox)().Single().Items.Cast(Of KeyValuePair(Of String, String))().Select(Function(item) item.Key & "=" & item.Value).ToArray()
+                dialog.CancelButton.PerformClick()
+            End Sub, Chooser)
+        Assert.Equal("", ASCOM.DriverAccess.Telescope.Choose(ProgId))
+        Return listed
+    End Function
+
+    <Fact>
+    Public Sub RegistrationAddsAndRemovesTheDriverInTheProfile()
+        Assert.Equal({ProgId & "=AP_Mini_v2 Telescope"}, ChooserList())
+        Regasm.Main({"/u", DriverDll})
+        Assert.Empty(ChooserList())
+    End Sub
+
+    <Fact>
+    Public Sub ChoosesTheDriverAndSetsItUpFromTheChooser()
+        WhenShown(Of Form)(
+            Sub(dialog)
+                WhenShown(Of SetupDialogForm)(
+                    Sub(setup)
+                        setup.Controls("TextBoxIPPort").Text = "7123"
+                        Click(setup, "OK_Button")
+                    End Sub)
+                dialog.Controls.OfType(Of Button)().Single(Function(b) b.Text = "Properties...").PerformClick()
+                dialog.AcceptButton.PerformClick()
+            End Sub, Chooser)
+        Click(form, "buttonChoose")
+        Assert.Equal(ProgId, form.Controls("labelDriverId").Text)
+        Assert.Equal("7123", ProfileValues()(2))
+        Assert.True(form.Controls("buttonConnect").Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub ConnectShowsTheDriverAndDisconnectOrClosingReleasesIt()
+        ChooseAndConnect()
+        Assert.Equal({"AP_Mini_v2 Telescope", "2.5.0", "Disconnect", "False"}, {form.Controls("Label1").Text, form.Controls("LabelDriverVersion").Text, form.Controls("buttonConnect").Text, form.Controls("buttonChoose").Enabled.ToString()})
+        Click(form, "buttonConnect")
+        Assert.Equal({"Connect", "True"}, {form.Controls("buttonConnect").Text, form.Controls("buttonChoose").Enabled.ToString()})
+        Click(form, "buttonConnect")
+        Dim driver As ASCOM.DriverAccess.Telescope = CType(GetType(Form1).GetField("driver", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form), ASCOM.DriverAccess.Telescope)
+        Assert.True(driver.Connected)
+        form.Close()
+        Assert.False(driver.Connected)
+    End Sub
+
+    <Fact>
+    Public Sub TestLogsWhatTheMountReports()
+        ChooseAndConnect()
+        mount.RA = 5.5
+        mount.Dec = -20.25
+        Click(form, "ButtonInfo")
+        Assert.Contains(vbCrLf & "Name = AP Mini v2" & vbCrLf & "SideOfPier = ", Log)
+        Assert.Contains(vbCrLf & "RightAscension = 5.5" & vbCrLf & "Declination = -20.25" & vbCrLf & "Altitude = ", Log)
+        Assert.Contains(vbCrLf & "SiteLongitude = " & (11 + 35 / 60), Log)
+    End Sub
+
+    <Fact>
+    Public Sub TestSlewMovesTheMountToTheTarget()
+        ChooseAndConnect()
+        Click(form, "Button1")
+        Assert.EndsWith("SlewToTargetAsync", Log)
+        Assert.Equal(5.80529, mount.RA, 0.001)
+        Assert.Equal(45.6666, mount.Dec, 0.001)
+    End Sub
+
+    <Fact>
+    Public Sub TrackingButtonsSetWhatTheMountTracksAt()
+        ChooseAndConnect()
+        Click(form, "ButtonLunar")
+        Assert.True(WaitFor(Function() mount.TrackingRate = Mount.Lunar))
+        Click(form, "ButtonStop")
+        Assert.True(WaitFor(Function() mount.TrackingRate = 0))
+        Click(form, "ButtonTstart")
+        Assert.True(WaitFor(Function() mount.TrackingRate = Mount.Lunar))
+        Click(form, "ButtonSolar")
+        Assert.True(WaitFor(Function() mount.TrackingRate = Mount.Solar))
+        Click(form, "ButtonSidereal")
+        Assert.True(WaitFor(Function() mount.TrackingRate = Mount.Sidereal))
+        Assert.EndsWith("Tracking Lunar" & vbCrLf & "Tracking Stop" & vbCrLf & "Tracking Start" & vbCrLf & "Tracking Solar" & vbCrLf & "Tracking Sidereal", Log)
+    End Sub
+
+    <Fact>
+    Public Sub TestMoveLeavesTheMountMovingEastAt30Times()
+        ChooseAndConnect()
+        Click(form, "Button2")
+        Assert.True(WaitFor(Function() mount.MoveRate = 30 And mount.Moving = "e"))
+        Assert.EndsWith("Move Axis 600x" & vbCrLf & "Move Axis 30x", Log)
+    End Sub
+
+    <Fact>
+    Public Sub RateButtonsLogTheDriversCollections()
+        ChooseAndConnect()
+        Click(form, "ButtonAxisRates")
+        Click(form, "ButtonTrckingRates")
+        Assert.Contains(vbCrLf & "axisPrimary " & Sid & "  " & 255 * Sid, Log)
+        Assert.Contains(vbCrLf & "axisSecondary " & 600 * Sid & "  " & 600 * Sid, Log)
+        Assert.EndsWith(vbCrLf & "0" & vbCrLf & "1" & vbCrLf & "2", Log)
+    End Sub
+
+    <Fact>
+    Public Sub AButtonPressedBeforeConnectLogsItsErrorAndClearEmptiesTheLog()
+        Click(form, "ButtonStop")
+        Assert.StartsWith(vbCrLf & "Tracking Stop" & vbCrLf & "Object reference not set", Log)
+        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(form.Controls("LabelClear"), {EventArgs.Empty})
+        Assert.Equal("", Log)
+    End Sub
+
+End Class
