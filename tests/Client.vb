@@ -9,7 +9,6 @@ Public Class ClientJobs
     Implements IDisposable
 
     Private Const Chooser As String = "ASCOM Telescope Chooser"
-    Private Const Sid As Double = 0.004166666665
     Private ReadOnly DriverDll As String = GetType(Telescope).Assembly.Location
     Private ReadOnly mount As Mount = StartMount("XPort")
     Private ReadOnly form As New Form1()

@@ -4,7 +4,6 @@ Imports ASCOM.DeviceInterface
 Imports Xunit
 
 Public Class DriverClasses
-    Private Const Sid As Double = 0.004166666665
 
     <Fact>
     Public Sub AxisRatesHoldTheMoveAxisRatesAndNoneForTheTertiaryAxis()

@@ -6,7 +6,6 @@ Imports Xunit
 
 ''' <summary>Each driver job through Telescope, created as a client creates it, against the mount stand-in.</summary>
 Public Class DriverJobs
-    Private Const Sid As Double = 0.004166666665
     Private mount As Mount
 
     <Fact>

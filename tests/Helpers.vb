@@ -5,6 +5,7 @@ Imports ASCOM.Utilities
 
 Module Helpers
     Public Const ProgId As String = "ASCOM.AP_Mini_v2.Telescope"
+    Public Const Sid As Double = 0.004166666665 ' The sidereal rate in degrees per second
     Private ReadOnly Names As String() = {"COM Port", "XPort IP Address", "XPort IP Port", "CP4 Network Connect"}
 
     ''' <summary>Points the driver's Profile settings at a link on this machine.</summary>

@@ -116,12 +116,11 @@ Namespace ASCOM.Utilities
         End Property
 
         Public Sub ClearBuffers()
-            received.Clear()
             If port IsNot Nothing Then
                 While ReadAvailable(0)
                 End While
-                received.Clear()
             End If
+            received.Clear()
         End Sub
 
         Public Sub Transmit(data As String)
