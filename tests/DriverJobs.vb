@@ -73,12 +73,15 @@ Public Class DriverJobs
         driver.TrackingRate = DriveRates.driveLunar
         Settle(driver)
         Assert.Equal(Mount.Lunar, mount.TrackingRate)
+        Assert.True(driver.Tracking)
         driver.Tracking = False
         Settle(driver)
         Assert.Equal(0, mount.TrackingRate)
+        Assert.False(driver.Tracking)
         driver.Tracking = True
         Settle(driver)
         Assert.Equal(Mount.Lunar, mount.TrackingRate)
+        Assert.True(driver.Tracking)
         driver.TrackingRate = DriveRates.driveSolar
         Settle(driver)
         Assert.Equal(Mount.Solar, mount.TrackingRate)

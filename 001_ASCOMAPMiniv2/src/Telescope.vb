@@ -75,6 +75,7 @@ Public Class Telescope
     Private TargetDEC As Double = 0 'Holds a target declination for MoveAxis
     Private LastTracking As String = "" 'Holds the command to execute the last used tracking rate
     Private CurrentTrackingRate As Integer
+    Private TrackingState As Boolean = True 'Holds the last state Tracking was set to
     ''' <summary>
     ''' Equals 1/240 degree, or 15 arcseconds, per second. MoveAxis divides by it to express
     ''' rates as multiples, and it is the starting GuideRate.
@@ -1182,9 +1183,9 @@ Public Class Telescope
         Get
             Dim ReturnValue As Boolean
 
-            ' The state is derived from the last command this instance sent, not read from the
-            ' mount. Before any Tracking or TrackingRate call it reports True.
-            If LastTracking = ":RT9#" Then ReturnValue = False Else ReturnValue = True
+            ' The state is the last one this instance set, not read from the mount. Before any
+            ' Tracking or TrackingRate call it reports True.
+            ReturnValue = TrackingState
             TL.LogMessage("Tracking", "Get - " & ReturnValue.ToString())
             Return ReturnValue
         End Get
@@ -1204,6 +1205,7 @@ Public Class Telescope
                     Command = ":RT9#"
                 End If
                 CommandBlind(Command)
+                TrackingState = value
             Catch ex As Exception
                 Throw New DriverException("Tracking Exception: " & ex.Message, 0)
             End Try
