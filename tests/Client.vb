@@ -55,20 +55,29 @@ Public Class ClientJobs
 
     <Fact>
     Public Sub ChoosesTheDriverAndSetsItUpFromTheChooser()
+        Dim mountPort As String = ProfileValues()(2)
+        SetProfile("XPort", 1, False)
         WhenShown(Of Form)(
             Sub(dialog)
                 WhenShown(Of SetupDialogForm)(
                     Sub(setup)
-                        setup.Controls("TextBoxIPPort").Text = "7123"
+                        setup.Controls("TextBoxIPPort").Text = mountPort
                         Click(setup, "OK_Button")
                     End Sub)
                 dialog.Controls.OfType(Of Button)().Single(Function(b) b.Text = "Properties...").PerformClick()
                 dialog.AcceptButton.PerformClick()
             End Sub, Chooser)
         Click(form, "buttonChoose")
-        Assert.Equal(ProgId, form.Controls("labelDriverId").Text)
-        Assert.Equal("7123", ProfileValues()(2))
+        Assert.Equal(mountPort, ProfileValues()(2))
         Assert.True(form.Controls("buttonConnect").Enabled)
+        ' The chosen id is kept: the form built at the next start shows it and connects to it.
+        Using nextStart As New Form1()
+            nextStart.Show()
+            Assert.Equal(ProgId, nextStart.Controls("labelDriverId").Text)
+            Click(nextStart, "buttonConnect")
+            Assert.Equal({"AP_Mini_v2 Telescope", "Disconnect"}, {nextStart.Controls("Label1").Text, nextStart.Controls("buttonConnect").Text})
+            nextStart.Close()
+        End Using
     End Sub
 
     <Fact>
