@@ -109,8 +109,7 @@ Public Class ClientJobs
         ChooseAndConnect()
         Click(form, "Button1")
         Assert.EndsWith("SlewToTargetAsync", Log)
-        Assert.Equal(5.80529, mount.RA, 0.001)
-        Assert.Equal(45.6666, mount.Dec, 0.001)
+        Assert.True(WaitFor(Function() mount.Reply("GR") & mount.Reply("GD") = "05:48:19.0#+45*40:00#"))
     End Sub
 
     <Fact>

@@ -41,13 +41,16 @@ Public Class DriverJobs
         driver.TargetRightAscension = 5.80529
         driver.TargetDeclination = 45.6666
         driver.SlewToTargetAsync()
+        Assert.True(driver.Slewing)
+        Assert.True(WaitFor(Function() Not driver.Slewing))
         Assert.Equal(5.80529, driver.RightAscension, 0.001)
         Assert.Equal(45.6666, driver.Declination, 0.001)
         Assert.Equal(5.80529, driver.TargetRightAscension)
         driver.SlewToCoordinatesAsync(10.25, -30.5)
+        Assert.True(WaitFor(Function() Not driver.Slewing))
         Assert.Equal({10.25, -30.5}, {Math.Round(mount.RA, 4), Math.Round(mount.Dec, 4)})
         driver.SlewToAltAzAsync(123.5, 45.25)
-        Assert.Equal(45.25, driver.Altitude, 0.01)
+        Assert.True(WaitFor(Function() Math.Abs(driver.Altitude - 45.25) < 0.01))
         Assert.Equal(123.5, driver.Azimuth, 0.01)
         driver.MoveAxis(TelescopeAxes.axisPrimary, 12 * Sid)
         driver.AbortSlew()
@@ -55,6 +58,16 @@ Public Class DriverJobs
         Assert.Equal("", mount.Moving)
         Assert.False(driver.Slewing)
         driver.Connected = False
+    End Sub
+
+    <Fact>
+    Public Sub AnswersTwoThreadsEachWithItsOwnReply()
+        Dim driver As ITelescopeV3 = Connect("XPort", mount)
+        driver.SyncToCoordinates(3.5, 20.25)
+        Dim decs As Task(Of Double()) = Task.Run(Function() Enumerable.Range(1, 200).Select(Function(i) driver.Declination).ToArray())
+        Dim ras As Double() = Enumerable.Range(1, 200).Select(Function(i) driver.RightAscension).ToArray()
+        Assert.All(ras, Sub(ra) Assert.Equal(3.5, ra, 0.001))
+        Assert.All(decs.Result, Sub(dec) Assert.Equal(20.25, dec, 0.001))
     End Sub
 
     <Fact>
@@ -172,25 +185,54 @@ Public Class DriverJobs
         Assert.Throws(Of NotConnectedException)(Function() driver.CommandString(":GR#"))
     End Sub
 
-    <Fact>
-    Public Sub RejectsAReplyItCannotRead()
+    ''' <summary>
+    ''' A driver connected over TCP to a mount that answers each command (without ':' and '#')
+    ''' with what reply gives: nothing for "", and it hangs up for Nothing.
+    ''' </summary>
+    Private Function ConnectToAMountThatReplies(reply As Func(Of String, String)) As ITelescopeV3
         Dim listener As New TcpListener(IPAddress.Loopback, 0)
         listener.Start()
         listener.BeginAcceptTcpClient(
             Sub(result)
-                Dim stream As NetworkStream = listener.EndAcceptTcpClient(result).GetStream()
-                Dim buffer(99) As Byte
-                Do While stream.Read(buffer, 0, 100) > 0
-                    stream.Write(Text.Encoding.ASCII.GetBytes("1x:ab#"), 0, 6)
+                Dim client As TcpClient = listener.EndAcceptTcpClient(result)
+                Dim buffer(0) As Byte, command As String = ""
+                Do While client.GetStream().Read(buffer, 0, 1) > 0
+                    command &= ChrW(buffer(0))
+                    If buffer(0) <> AscW("#") Then Continue Do
+                    Dim answer As String = reply(command.Trim(":"c, "#"c))
+                    command = ""
+                    If answer Is Nothing Then Exit Do
+                    client.GetStream().Write(Text.Encoding.ASCII.GetBytes(answer), 0, answer.Length)
                 Loop
+                client.Close()
             End Sub, Nothing)
         SetProfile("XPort", CType(listener.LocalEndpoint, IPEndPoint).Port, False)
         Dim driver As ITelescopeV3 = CType(CreateObject(ProgId), ITelescopeV3)
         driver.Connected = True
+        Return driver
+    End Function
+
+    <Fact>
+    Public Sub RejectsAReplyItCannotRead()
+        Dim driver As ITelescopeV3 = ConnectToAMountThatReplies(Function(command) If(command = "GR", "1x:ab#", ""))
         Dim failure As Exception = Record.Exception(Function() driver.RightAscension)
         Assert.IsType(Of DriverException)(failure)
         Assert.StartsWith("RightAscension Exception:", failure.Message)
         driver.Connected = False
+    End Sub
+
+    <Fact>
+    Public Sub ReadsLowPrecisionAndOverlongRepliesAndFailsWhenTheMountHangsUp()
+        Dim replies As New Dictionary(Of String, String) From {{"U", ""}, {"GD", "-12*34#"}, {"GA", "+45*30#"}, {"GZ", "123*45#"}, {"Gt", "+48*08#"}, {"Sr", "1" & vbLf}}
+        Dim driver As ITelescopeV3 = ConnectToAMountThatReplies(Function(command) If(replies.ContainsKey(Left(command, 2)), replies(Left(command, 2)), Nothing))
+        Assert.Equal({-12.5667, 45.5, 123.75, 48.1333}, {Math.Round(driver.Declination, 4), driver.Altitude, driver.Azimuth, Math.Round(driver.SiteLatitude, 4)})
+        driver.TargetRightAscension = 5
+        Dim hungUp As Task = Task.Run(
+            Sub()
+                Assert.IsType(Of DriverException)(Record.Exception(Function() driver.RightAscension))
+                Assert.IsType(Of DriverException)(Record.Exception(Sub() driver.TargetDeclination = 1))
+            End Sub)
+        Assert.True(hungUp.Wait(5000))
     End Sub
 
 End Class

@@ -7,14 +7,19 @@ Module Example
         Console.WriteLine("Connected = " & telescope.Connected)
 
         telescope.SlewToCoordinatesAsync(5.5, 20.25)
-        Console.WriteLine("SlewToCoordinatesAsync(5.5, 20.25): RightAscension = " & telescope.RightAscension & ", Declination = " & telescope.Declination)
+        Console.Write("SlewToCoordinatesAsync(5.5, 20.25): Slewing = " & telescope.Slewing)
+        Do While telescope.Slewing
+            Threading.Thread.Sleep(100)
+        Loop
+        Console.WriteLine(", once it reads False: RightAscension = " & telescope.RightAscension & ", Declination = " & telescope.Declination)
         telescope.SyncToCoordinates(6.25, 30.5)
         Console.WriteLine("SyncToCoordinates(6.25, 30.5): RightAscension = " & telescope.RightAscension & ", Declination = " & telescope.Declination)
         telescope.TargetRightAscension = 7.75
         telescope.SyncToTarget()
         Console.WriteLine("TargetRightAscension = 7.75, SyncToTarget: RightAscension = " & telescope.RightAscension & ", Declination = " & telescope.Declination)
         telescope.SlewToAltAzAsync(135.5, 40.25)
-        Console.WriteLine("SlewToAltAzAsync(135.5, 40.25): Altitude = " & telescope.Altitude & ", Azimuth = " & telescope.Azimuth)
+        Threading.Thread.Sleep(1000)
+        Console.WriteLine("SlewToAltAzAsync(135.5, 40.25), a second on: Altitude = " & telescope.Altitude & ", Azimuth = " & telescope.Azimuth)
         telescope.AbortSlew()
         Console.WriteLine("AbortSlew: Slewing = " & telescope.Slewing)
 

@@ -82,6 +82,7 @@ Public Class Telescope
     ''' </summary>
     Friend Shared Sid_Deg_Sec As Double = 0.004166666665 ' Sidereal rate in degrees per second
     Private IsSlewing As Boolean = False
+    Private IsGoingTo As Boolean = False ' True from the start of a goto until the mount reports its target
 
     'Used for Ethernet to serial transmission
     Private tcpClient As New TcpClient
@@ -94,6 +95,7 @@ Public Class Telescope
     Private NumBytesRead As Integer = 0 ' Number of bytes read 
     Private GuideRate As Double = Sid_Deg_Sec
     Private PulseGuiding As Boolean = False
+    Private MountLock As New Object ' Held for each command and its reply, so exchanges from two threads never interleave
 
     ''' <summary>
     ''' Initialises a new instance of the <see cref="Telescope"/> class.
@@ -171,9 +173,9 @@ Public Class Telescope
 
     ''' <summary>
     ''' This only sends; no reply is read here. Callers that expect a reply must follow with
-    ''' ReceiveDataTerminated or ReceiveDataCounted on the same link. Raw has no effect. The
-    ''' Boolean return is converted to the string "True". ASCII gives one byte per character, so
-    ''' Command.Length is also the byte count.
+    ''' ReceiveDataTerminated or ReceiveDataCounted on the same link, holding MountLock over
+    ''' both. Raw has no effect. The Boolean return is converted to the string "True". ASCII
+    ''' gives one byte per character, so Command.Length is also the byte count.
     ''' </summary>
     Public Function CommandString(ByVal Command As String, Optional Raw As Boolean = False) As String Implements ITelescopeV3.CommandString
         CheckConnected("CommandString")
@@ -247,7 +249,7 @@ Public Class Telescope
                         CommandBlind(":U#")
                     End If
                 Else
-                    If (comPort = "XPort") Or (comPort = "CP4 IP") Then
+                    If SocketIsOpen Then    ' The link in use, whatever comPort says by now
                         connectedState = False
                         TL.LogMessage("Connected Set", "Disconnecting from " & comPort & " " & APipAddress & ":" & APipPort)
                         tcpClient.Close()
@@ -315,6 +317,7 @@ Public Class Telescope
     ''' instance.
     ''' </summary>
     Public Sub Dispose() Implements ITelescopeV3.Dispose
+        Connected = False ' Releases the port or socket if still connected
         ' Clean up the trace logger and util objects
         TL.Enabled = False
         TL.Dispose()
@@ -328,9 +331,10 @@ Public Class Telescope
 
 #Region "ITelescope Implementation"
     Public Sub AbortSlew() Implements ITelescopeV3.AbortSlew
-        ' No reply is read. IsSlewing is cleared once the command has been sent.
+        ' No reply is read. IsSlewing and IsGoingTo are cleared once the command has been sent.
         CommandBlind(":Q#")
         IsSlewing = False
+        IsGoingTo = False
     End Sub
 
     Public ReadOnly Property AlignmentMode As AlignmentModes Implements ITelescopeV3.AlignmentMode
@@ -342,8 +346,8 @@ Public Class Telescope
 
     ''' <summary>
     ''' The reply is read by position: sign first, two degree digits, minutes at 5-6 and seconds
-    ''' at 8-9. Example: "+45*30:15#" gives 45.50417. The sign is applied after summing, so
-    ''' minutes and seconds share it.
+    ''' at 8-9; the low-precision "sDD*MM#" has none. Example: "+45*30:15#" gives 45.50417. The
+    ''' sign is applied after summing, so minutes and seconds share it.
     ''' </summary>
     Public ReadOnly Property Altitude As Double Implements ITelescopeV3.Altitude
         Get
@@ -351,12 +355,14 @@ Public Class Telescope
             Dim sAlt As String
             Dim Alt As Double
             Try
-                CommandBlind(":GA#")
-                ReceiveDataTerminated(ReturnStr, "#")
+                SyncLock MountLock
+                    CommandBlind(":GA#")
+                    ReceiveDataTerminated(ReturnStr, "#")
+                End SyncLock
                 Dim sSign As String = Mid(ReturnStr, 1, 1)
                 Dim iDeg As Integer = CInt(Mid(ReturnStr, 2, 2))
                 Dim iMin As Integer = CInt(Mid(ReturnStr, 5, 2))
-                Dim iSec As Single = CSng(Mid(ReturnStr, 8, 2))
+                Dim iSec As Single = If(ReturnStr.Length < 10, 0, CSng(Mid(ReturnStr, 8, 2)))
                 Alt = iDeg + iMin / 60 + iSec / 3600
                 If sSign = "-" Then Alt *= -1 ' Then return a minus value
                 sAlt = Format(Alt, "0.0")
@@ -415,15 +421,17 @@ Public Class Telescope
             Dim sAz As String
             Dim Az As Double
             Try
-                CommandBlind(":GZ#")
-                ReceiveDataTerminated(ReturnStr, "#")
+                SyncLock MountLock
+                    CommandBlind(":GZ#")
+                    ReceiveDataTerminated(ReturnStr, "#")
+                End SyncLock
                 Dim Sec As Single = 0
                 Dim iPos1 As Integer = InStr(ReturnStr, "+")
                 Dim iPos2 As Integer = InStr(ReturnStr, "*")
                 Dim iPos5 As Integer = iPos2 + 3  ' Extract multiples of 3 or 10s for positive of 0 for negative
                 Dim Deg As Integer = CInt(Mid(ReturnStr, iPos1 + 1, iPos2 - iPos1 - 1))
                 Dim iMin As Integer = CInt(Mid(ReturnStr, iPos2 + 1, 2))
-                Sec = CSng(Mid(ReturnStr, iPos5 + 1, 2))
+                If ReturnStr.Length > iPos5 + 2 Then Sec = CSng(Mid(ReturnStr, iPos5 + 1, 2))
                 Az = Deg + iMin / 60 + Sec / 3600
                 sAz = Format(Az, "0.0")
                 TL.LogMessage("Azimuth", "Get - " & utilities.HoursToHMS(Az) & " " & sAz & "  " & ReturnStr)
@@ -560,14 +568,16 @@ Public Class Telescope
         Get
             Dim ReturnStr As String = ""
             Try
-                CommandBlind(":GD#")
-                ReceiveDataTerminated(ReturnStr, "#")
+                SyncLock MountLock
+                    CommandBlind(":GD#")
+                    ReceiveDataTerminated(ReturnStr, "#")
+                End SyncLock
                 Dim sSign As String = Mid(ReturnStr, 1, 1)
                 Dim iDeg As Integer = CInt(Mid(ReturnStr, 2, 2))
                 Dim iMin As Integer = CInt(Mid(ReturnStr, 5, 2))
                 Dim Sec As Single
-                ' Example: "-12*34:56#" gives -12.58222.
-                If ReturnStr.Length < 7 Then
+                ' Example: "-12*34:56#" gives -12.58222; the low-precision "-12*34#" has no seconds.
+                If ReturnStr.Length < 10 Then
                     Sec = 0
                 Else
                     Sec = CSng(Mid(ReturnStr, 8, 2))
@@ -783,6 +793,7 @@ Public Class Telescope
                 Case GuideDirections.guideSouth : PulseGuiding = True : MoveAxis(TelescopeAxes.axisSecondary, GuideRate * -1) : utilities.WaitForMilliseconds(Duration) : MoveAxis(TelescopeAxes.axisSecondary, 0) : PulseGuiding = False
             End Select
         Catch ex As Exception
+            PulseGuiding = False
             Throw New DriverException("PulseGuide Exception: " & ex.Message, 0)
         End Try
     End Sub
@@ -791,8 +802,10 @@ Public Class Telescope
         Get
             Dim ReturnStr As String = ""
             Try
-                CommandBlind(":GR#")
-                ReceiveDataTerminated(ReturnStr, "#")
+                SyncLock MountLock
+                    CommandBlind(":GR#")
+                    ReceiveDataTerminated(ReturnStr, "#")
+                End SyncLock
                 Dim iHH As Integer = CType(Mid(ReturnStr, 1, 2), Integer)
                 Dim iMM As Integer = CType(Mid(ReturnStr, 4, 2), Integer)
                 Dim iSS As Single
@@ -835,8 +848,10 @@ Public Class Telescope
             Dim ReturnStr As String = ""
             Dim spr As Integer = -1
             Try
-                CommandBlind(":pS#") ' AP GM duino reports scope side of pier
-                ReceiveDataTerminated(ReturnStr, "#")
+                SyncLock MountLock
+                    CommandBlind(":pS#") ' AP GM duino reports scope side of pier
+                    ReceiveDataTerminated(ReturnStr, "#")
+                End SyncLock
                 ' The comparison includes the '#', since the terminated read keeps it. Any
                 ' other reply returns -1, which is pierUnknown.
                 If ReturnStr = "East#" Then spr = 0
@@ -859,8 +874,10 @@ Public Class Telescope
             Dim ReturnStr As String = ""
             Dim sST As String
             Try
-                CommandBlind(":GS#")
-                ReceiveDataTerminated(ReturnStr, "#")
+                SyncLock MountLock
+                    CommandBlind(":GS#")
+                    ReceiveDataTerminated(ReturnStr, "#")
+                End SyncLock
                 Dim iHH As Integer = CInt(Mid(ReturnStr, 1, 2))
                 Dim iMM As Integer = CInt(Mid(ReturnStr, 4, 2))
                 Dim iSS As Single
@@ -901,13 +918,15 @@ Public Class Telescope
             Dim SiteLat As Double
             Dim sSign As String
             Try
-                CommandBlind(":Gt#")
-                ReceiveDataTerminated(ReturnStr, "#")
+                SyncLock MountLock
+                    CommandBlind(":Gt#")
+                    ReceiveDataTerminated(ReturnStr, "#")
+                End SyncLock
                 ' Fixed positions as in Altitude. Example: "-33*52:10#" gives -33.86944.
                 sSign = Mid(ReturnStr, 1, 1)
                 iDeg = CInt(Mid(ReturnStr, 2, 2))
                 iMin = CInt(Mid(ReturnStr, 5, 2))
-                Sec = CSng(Mid(ReturnStr, 8, 2))
+                If ReturnStr.Length >= 10 Then Sec = CSng(Mid(ReturnStr, 8, 2))
                 SiteLat = iDeg + iMin / 60 + Sec / 3600
                 If sSign = "-" Then SiteLat *= -1 ' Then return a minus value
                 TL.LogMessage("SiteLatitude", "Get - " & utilities.HoursToHMS(SiteLat) & "  " & ReturnStr)
@@ -926,8 +945,10 @@ Public Class Telescope
         Get
             Dim ReturnStr As String = ""
             Try
-                CommandBlind(":Gg#")
-                ReceiveDataTerminated(ReturnStr, "#")
+                SyncLock MountLock
+                    CommandBlind(":Gg#")
+                    ReceiveDataTerminated(ReturnStr, "#")
+                End SyncLock
                 Dim iDeg As Integer
                 Dim iMin As Integer
                 Dim Sec As Single = 0
@@ -986,8 +1007,10 @@ Public Class Telescope
             Dim utl As New Util
             Dim sAzimuth As String = utl.DegreesToDMS(Azimuth, ":", ":", "", 0)
             Dim AzCommand As String = ":Sz " & sAzimuth & "#"
-            CommandBlind(AzCommand)
-            ReceiveDataCounted(ReturnStr, 1)
+            SyncLock MountLock
+                CommandBlind(AzCommand)
+                ReceiveDataCounted(ReturnStr, 1)
+            End SyncLock
             TL.LogMessage("TargetAzimuth ", AzCommand & " " & ReturnStr)
             If ReturnStr <> "1" Then TL.LogMessage("SetAZ ", "response = '" & ReturnStr & "' should be '1'")
         Catch ex As Exception
@@ -1003,8 +1026,10 @@ Public Class Telescope
                 sSignAlt = ""
             End If
             Dim AltCommand As String = ":Sa " & sSignAlt & sAltitude & "#"
-            CommandBlind(AltCommand)
-            ReceiveDataCounted(ReturnStr, 1)
+            SyncLock MountLock
+                CommandBlind(AltCommand)
+                ReceiveDataCounted(ReturnStr, 1)
+            End SyncLock
             TL.LogMessage("TargetAltitude ", AltCommand & " " & ReturnStr)
             If ReturnStr <> "1" Then TL.LogMessage("SetALT ", "response = '" & ReturnStr & "' should be '1'")
         Catch ex As Exception
@@ -1013,8 +1038,10 @@ Public Class Telescope
 
         ' Now start the slew
         Try
-            CommandBlind(":MS#")
-            ReceiveDataCounted(ReturnStr, 1)
+            SyncLock MountLock
+                CommandBlind(":MS#")
+                ReceiveDataCounted(ReturnStr, 1)
+            End SyncLock
             TL.LogMessage("SlewToAltAzAsync", ReturnStr)
             If ReturnStr <> "0" Then MsgBox("SlewToAltAzAsync response = '" & ReturnStr & "' should be '0'")
         Catch ex As Exception
@@ -1024,13 +1051,16 @@ Public Class Telescope
     End Sub
 
     ''' <summary>
-    ''' Dec is set before RA, then the slew starts. This returns as soon as the mount answers
-    ''' ":MS#", without waiting for the slew to end, and Slewing is not changed.
+    ''' Dec is set before RA, then the slew starts. This returns once the goto has ended: the
+    ''' mount has reached the target, or the slew was refused or aborted.
     ''' </summary>
     Public Sub SlewToCoordinates(ByVal RightAscension As Double, ByVal Declination As Double) Implements ITelescopeV3.SlewToCoordinates
         SetDEC(Declination)
         SetRA(RightAscension)
         SlewToTargetAsync()
+        Do While Slewing And IsGoingTo ' Slewing updates IsGoingTo; an axis moved by MoveAxis does not hold this
+            utilities.WaitForMilliseconds(100)
+        Loop
     End Sub
 
     Public Sub SlewToCoordinatesAsync(ByVal RightAscension As Double, ByVal Declination As Double) Implements ITelescopeV3.SlewToCoordinatesAsync
@@ -1048,23 +1078,28 @@ Public Class Telescope
     Public Sub SlewToTargetAsync() Implements ITelescopeV3.SlewToTargetAsync
         Dim ReturnStr As String = ""
         Try
-            CommandBlind(":MS#")
-            ReceiveDataCounted(ReturnStr, 1)
+            SyncLock MountLock
+                CommandBlind(":MS#")
+                ReceiveDataCounted(ReturnStr, 1)
+            End SyncLock
             TL.LogMessage("SlewToTargetAsync", ":MS# " & ReturnStr)
-            ' A reply other than "0" opens a message box but does not throw.
-            If ReturnStr <> "0" Then MsgBox("SlewToTargetAsync response = '" & ReturnStr & "' should be '0'")
+            ' A reply other than "0" opens a message box but does not throw; "0" starts the goto
+            ' that Slewing follows.
+            If ReturnStr <> "0" Then MsgBox("SlewToTargetAsync response = '" & ReturnStr & "' should be '0'") Else IsGoingTo = True
         Catch ex As Exception
             Throw New DriverException("SlewToTargetAsync Exception: " & ex.Message, 0)
         End Try
     End Sub
 
     ''' <summary>
-    ''' This reflects only MoveAxis and AbortSlew; goto slews started by ":MS#" leave it
-    ''' unchanged.
+    ''' True while MoveAxis moves an axis, and from a goto that SlewToTargetAsync started until
+    ''' RightAscension and Declination read the target to within one arcminute. The alt/az slew
+    ''' is not followed. AbortSlew clears both.
     ''' </summary>
     Public ReadOnly Property Slewing() As Boolean Implements ITelescopeV3.Slewing
         Get
-            Return IsSlewing
+            If IsGoingTo Then IsGoingTo = Math.Abs(((RightAscension - TargetRA) Mod 24 + 36) Mod 24 - 12) * 15 > 1 / 60 Or Math.Abs(Declination - TargetDEC) > 1 / 60
+            Return IsSlewing Or IsGoingTo
         End Get
     End Property
 
@@ -1085,8 +1120,10 @@ Public Class Telescope
             ' Now sync
             Dim Command As String = ":CMR#"
             Dim ReturnStr As String = ""
-            CommandBlind(Command)
-            ReceiveDataCounted(ReturnStr, 33)
+            SyncLock MountLock
+                CommandBlind(Command)
+                ReceiveDataCounted(ReturnStr, 33)
+            End SyncLock
             TL.LogMessage("SyncToCoordinates", ":CMR# " & ReturnStr)
             If ReturnStr.Length <> 33 Then MsgBox("SyncToCoordinates response = '" & ReturnStr & "' should be 'Coordinates     matched.        #'")
         Catch ex As Exception
@@ -1099,8 +1136,10 @@ Public Class Telescope
         Dim ReturnStr As String = ""
         Try
             ' The same ":CMR#" reply is read up to its '#' here instead of by count.
-            CommandBlind(":CMR#")
-            ReceiveDataTerminated(ReturnStr, "#")
+            SyncLock MountLock
+                CommandBlind(":CMR#")
+                ReceiveDataTerminated(ReturnStr, "#")
+            End SyncLock
             TL.LogMessage("SyncToTarget", ReturnStr)
         Catch ex As Exception
             Throw New DriverException("SyncToTarget Exception: " & ex.Message, 0)
@@ -1136,8 +1175,10 @@ Public Class Telescope
             End If
             Dim Command As String = ":Sd " & sSignDec & sDEC & "#"
             Dim ReturnStr As String = ""
-            CommandBlind(Command)
-            ReceiveDataCounted(ReturnStr, 1)
+            SyncLock MountLock
+                CommandBlind(Command)
+                ReceiveDataCounted(ReturnStr, 1)
+            End SyncLock
             TL.LogMessage("TargetDeclination ", Command & " " & ReturnStr)
             If ReturnStr <> "1" Then TL.LogMessage("SetDEC ", "response = '" & ReturnStr & "' should be '1'")
             TargetDEC = Value
@@ -1169,8 +1210,10 @@ Public Class Telescope
             Dim sRA As String = utl.DegreesToDMS(Value, ":", ":", "", 1)
             Dim Command As String = ":Sr " & sRA & "#"
             Dim ReturnStr As String = ""
-            CommandBlind(Command)
-            ReceiveDataCounted(ReturnStr, 1)
+            SyncLock MountLock
+                CommandBlind(Command)
+                ReceiveDataCounted(ReturnStr, 1)
+            End SyncLock
             TL.LogMessage("TargetRightAscesion ", Command & " " & ReturnStr)
             If ReturnStr <> "1" Then TL.LogMessage("SetRA ", "response = '" & ReturnStr & "' should be '1'")
             TargetRA = Value
@@ -1308,8 +1351,8 @@ Public Class Telescope
     ''' single character is compared, so Term must be one character. With a CP4 the terminator
     ''' is always a line feed, whatever Term says, and it is cut off before returning; the
     ''' caller's own terminator, such as '#', stays in the result. Each Read waits at most the
-    ''' client's receive timeout and then throws, and the callers turn that into a
-    ''' DriverException.
+    ''' client's receive timeout and then throws, as it does when the mount closes the link, and
+    ''' the callers turn that into a DriverException.
     ''' </summary>
     Function GetTheResponseTerminated(ByVal Term As String) ' Reads from an ethernet network stream
         Dim ReturnStr As String = ""
@@ -1321,6 +1364,7 @@ Public Class Telescope
         ' Read the mount response into the ReturnStr string and return it
         Do
             NumBytesRead = networkStream.Read(MountRec, 0, MountRec.Length)
+            If NumBytesRead = 0 Then Throw New IO.IOException("The mount closed the connection")
             ReturnStr = ReturnStr & Encoding.ASCII.GetString(MountRec, 0, NumBytesRead)
         Loop While Right(ReturnStr, CInt("1")) <> Termination
         If APCP4 Then ReturnStr = Mid(ReturnStr, 1, ReturnStr.Length - 1) ' Remove the LineFeed terminator
@@ -1334,17 +1378,19 @@ Public Class Telescope
     End Function
 
     ''' <summary>
-    ''' Reads until exactly Cnt characters have built up. One Read takes at most 51 bytes, the
-    ''' size of MountRec, so longer replies arrive over several passes.
+    ''' Reads until Cnt characters have built up and returns those Cnt. One Read takes at most 51
+    ''' bytes, the size of MountRec, so longer replies arrive over several passes. A closed link
+    ''' throws, as in GetTheResponseTerminated.
     ''' </summary>
     Function GetTheResponseCounted(ByVal Cnt As Integer) ' Reads from an ethernet network stream
         Dim ReturnStr As String = ""
         ' Read the wanted response into the ReturnStr string and return it
         Do
             NumBytesRead = networkStream.Read(MountRec, 0, MountRec.Length)
+            If NumBytesRead = 0 Then Throw New IO.IOException("The mount closed the connection")
             ReturnStr = ReturnStr & Encoding.ASCII.GetString(MountRec, 0, NumBytesRead)
-        Loop While ReturnStr.Length <> Cnt
-        Return ReturnStr
+        Loop While ReturnStr.Length < Cnt
+        Return Mid(ReturnStr, 1, Cnt)
     End Function
 
     ''' <summary>

@@ -21,8 +21,13 @@ Public Class Mount
     Public MoveRate As Double = 1
     Public Moving As String = ""
 
+    ''' <summary>How long a goto takes to reach its target, in seconds.</summary>
+    Public Const SlewSeconds As Double = 0.5
+
     Private targetRA, targetDec, targetAz, targetAlt As Double
     Private targetIsAltAz As Boolean
+    ''' <summary>Where the last goto or sync ends, and the seconds left of the goto under way.</summary>
+    Private goRA, goDec, slewLeft As Double
     Private lastTime As DateTime = DateTime.UtcNow
 
     Public Sub New()
@@ -101,9 +106,12 @@ Public Class Mount
                     Return "1"
                 Case "MS"
                     GoToTarget()
+                    slewLeft = SlewSeconds
                     Return "0"
                 Case "CM"
                     GoToTarget()
+                    RA = goRA
+                    Dec = goDec
                     Return "Coordinates     matched.        #"
                 Case "RT" : TrackingRate = If(command = "RT9", 0, {Lunar, Solar, Sidereal}(CInt(command.Substring(2))))
                 Case "RG" : MoveRate = {0.25, 0.5, 1}(CInt(command.Substring(2)))
@@ -114,19 +122,28 @@ Public Class Mount
                     Moving = Moving.Replace(Opposite(direction), "").Replace(direction, "") & direction
                 Case "Q", "Qe", "Qw", "Qn", "Qs"
                     Moving = If(name = "Q", "", Moving.Replace(command.Substring(1), ""))
+                    If name = "Q" Then slewLeft = 0
             End Select
             Return Nothing
         End SyncLock
     End Function
 
     ''' <summary>
-    ''' Moves the position on to now: the right ascension runs with the sky less the tracking
-    ''' rate, and each moving direction adds the move rate (east raises RA, north raises Dec).
+    ''' Moves the position on to now: a goto under way moves it straight on towards its end in
+    ''' the time left; else the right ascension runs with the sky less the tracking rate, and
+    ''' each moving direction adds the move rate (east raises RA, north raises Dec).
     ''' </summary>
     Private Sub Advance()
         Dim now As DateTime = DateTime.UtcNow
         Dim seconds As Double = (now - lastTime).TotalSeconds
         lastTime = now
+        If slewLeft > 0 Then
+            Dim part As Double = Math.Min(seconds / slewLeft, 1)
+            RA += (goRA - RA) * part
+            Dec += (goDec - Dec) * part
+            slewLeft -= seconds
+            Return
+        End If
         Dim moved As Double = MoveRate * Sidereal * seconds
         RA += (Sidereal - TrackingRate) * seconds / 54000
         If Moving.Contains("e") Then RA += moved / 54000
@@ -136,15 +153,16 @@ Public Class Mount
         RA = (RA Mod 24 + 24) Mod 24
     End Sub
 
+    ''' <summary>Sets where the goto or sync ends: the target, or the target altitude and azimuth now.</summary>
     Private Sub GoToTarget()
         If targetIsAltAz Then
             Dim lat As Double = Radians(SiteLatitude), alt As Double = Radians(targetAlt), az As Double = Radians(targetAz)
-            Dec = Degrees(Math.Asin(Math.Sin(alt) * Math.Sin(lat) + Math.Cos(alt) * Math.Cos(lat) * Math.Cos(az)))
+            goDec = Degrees(Math.Asin(Math.Sin(alt) * Math.Sin(lat) + Math.Cos(alt) * Math.Cos(lat) * Math.Cos(az)))
             Dim ha As Double = Math.Atan2(-Math.Sin(az) * Math.Cos(alt), Math.Sin(alt) * Math.Cos(lat) - Math.Cos(alt) * Math.Sin(lat) * Math.Cos(az))
-            RA = ((LocalSiderealTime() - Degrees(ha) / 15) Mod 24 + 24) Mod 24
+            goRA = ((LocalSiderealTime() - Degrees(ha) / 15) Mod 24 + 24) Mod 24
         Else
-            RA = targetRA
-            Dec = targetDec
+            goRA = targetRA
+            goDec = targetDec
         End If
     End Sub
 
