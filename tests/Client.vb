@@ -87,10 +87,9 @@ Public Class ClientJobs
         Click(form, "buttonConnect")
         Assert.Equal({"Connect", "True"}, {form.Controls("buttonConnect").Text, form.Controls("buttonChoose").Enabled.ToString()})
         Click(form, "buttonConnect")
-        Dim driver As ASCOM.DriverAccess.Telescope = CType(GetType(Form1).GetField("driver", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form), ASCOM.DriverAccess.Telescope)
-        Assert.True(driver.Connected)
+        Assert.True(WaitFor(Function() mount.Connections = 1))
         form.Close()
-        Assert.False(driver.Connected)
+        Assert.True(WaitFor(Function() mount.Connections = 0))
     End Sub
 
     <Fact>
@@ -129,11 +128,11 @@ Public Class ClientJobs
     End Sub
 
     <Fact>
-    Public Sub TestMoveLeavesTheMountMovingEastAt30Times()
+    Public Sub TestMoveRunsEachRateAndStops()
         ChooseAndConnect()
         Click(form, "Button2")
-        Assert.True(WaitFor(Function() mount.MoveRate = 30 And mount.Moving = "e"))
-        Assert.EndsWith("Move Axis 600x" & vbCrLf & "Move Axis 30x", Log)
+        Assert.True(WaitFor(Function() mount.MoveRate = 30 And mount.Moving = ""))
+        Assert.EndsWith("Move Axis 600x" & vbCrLf & "Move Axis 30x" & vbCrLf & "Move Axis Stop", Log)
     End Sub
 
     <Fact>

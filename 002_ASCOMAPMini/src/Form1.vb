@@ -15,7 +15,8 @@ Public Class Form1
             driver.Connected = False
         Else
             ' A new driver object is created on every connect. Disconnect keeps the old instance
-            ' and only clears Connected.
+            ' and only clears Connected; it is disposed here, before it is replaced.
+            If driver IsNot Nothing Then driver.Dispose()
             driver = New DriverAccess.Telescope(My.Settings.DriverId)
             driver.Connected = True
             ' These properties are read only after Connected is set to True, because many drivers
@@ -30,6 +31,7 @@ Public Class Form1
         If IsConnected Then
             driver.Connected = False
         End If
+        If driver IsNot Nothing Then driver.Dispose()
     End Sub
 
     Private Sub SetUIState()
@@ -249,7 +251,7 @@ Public Class Form1
         Try
             RichTextBoxCmds.SelectedText = NL & "Move Axis 0.1x"
             driver.MoveAxis(DeviceInterface.TelescopeAxes.axisPrimary, 0.1 * va)
-            ' Sleep blocks the UI thread, so the form freezes for about 3.5 seconds while each
+            ' Sleep blocks the UI thread, so the form freezes for about 4 seconds while each
             ' rate runs for half a second.
             Threading.Thread.Sleep(500)
             RichTextBoxCmds.SelectedText = NL & "Move Axis 0.25x"
@@ -271,9 +273,10 @@ Public Class Form1
             driver.MoveAxis(DeviceInterface.TelescopeAxes.axisPrimary, 600.0 * va)
             Threading.Thread.Sleep(500)
             RichTextBoxCmds.SelectedText = NL & "Move Axis 30x"
-            ' There is no pause or later MoveAxis call after this one, so the axis is still moving
-            ' at 30x when the handler returns.
             driver.MoveAxis(DeviceInterface.TelescopeAxes.axisPrimary, 30 * va)
+            Threading.Thread.Sleep(500)
+            RichTextBoxCmds.SelectedText = NL & "Move Axis Stop"
+            driver.MoveAxis(DeviceInterface.TelescopeAxes.axisPrimary, 0)
         Catch ex As Exception
             RichTextBoxCmds.SelectedText = NL & ex.Message
         End Try
@@ -292,17 +295,17 @@ Public Class Form1
             Next
 
         Catch ex As Exception
+            RichTextBoxCmds.SelectedText = NL & ex.Message
         End Try
         Try
 
             rr = driver.AxisRates(DeviceInterface.TelescopeAxes.axisSecondary)
-            ' Any failure in this block is swallowed without a log line, so a missing secondary
-            ' axis shows only as an empty result.
             For i = 1 To rr.Count
                 RichTextBoxCmds.SelectedText = NL & "axisSecondary " & rr.Item(i).Minimum & "  " & rr.Item(i).Maximum
             Next
 
         Catch ex As Exception
+            RichTextBoxCmds.SelectedText = NL & ex.Message
         End Try
 
     End Sub

@@ -168,6 +168,10 @@ Namespace ASCOM.DriverAccess
         Public Sub SlewToTargetAsync()
             device.SlewToTargetAsync()
         End Sub
+
+        Public Sub Dispose()
+            device.Dispose()
+        End Sub
     End Class
 
 End Namespace

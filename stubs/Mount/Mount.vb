@@ -20,6 +20,8 @@ Public Class Mount
     ''' <summary>The move rate last set, in times sidereal, and the directions moving (of "ewns").</summary>
     Public MoveRate As Double = 1
     Public Moving As String = ""
+    ''' <summary>The connections open now.</summary>
+    Public Connections As Integer
 
     ''' <summary>How long a goto takes to reach its target, in seconds.</summary>
     Public Const SlewSeconds As Double = 0.5
@@ -60,6 +62,7 @@ Public Class Mount
     Private Sub Serve(client As TcpClient, cp4 As Boolean)
         Dim buffer(255) As Byte
         Dim pending As String = ""
+        Interlocked.Increment(Connections)
         Try
             Using client
                 Dim stream As NetworkStream = client.GetStream()
@@ -79,6 +82,8 @@ Public Class Mount
                 Loop
             End Using
         Catch ex As IO.IOException
+        Finally
+            Interlocked.Decrement(Connections)
         End Try
     End Sub
 
