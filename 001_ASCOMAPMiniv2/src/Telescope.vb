@@ -154,9 +154,8 @@ Public Class Telescope
     End Function
 
     Public Sub CommandBlind(ByVal Command As String, Optional Raw As Boolean = False) Implements ITelescopeV3.CommandBlind
-        Dim tmp As String
         CheckConnected("CommandBlind")
-        tmp = CommandString(Command, Raw)
+        CommandString(Command, Raw)
     End Sub
 
     ''' <summary>
@@ -164,10 +163,8 @@ Public Class Telescope
     ''' still receives the command.
     ''' </summary>
     Public Function CommandBool(ByVal Command As String, Optional ByVal Raw As Boolean = False) As Boolean Implements ITelescopeV3.CommandBool
-
-        Dim ret As String
         CheckConnected("CommandBool")
-        ret = CommandString(Command, Raw)
+        CommandString(Command, Raw)
         Throw New MethodNotImplementedException("CommandBool")
     End Function
 
@@ -183,8 +180,7 @@ Public Class Telescope
             SerPort.Transmit(Command)
         Else
             ' Send the command over the NetworkStream.
-            Dim cmdACPString As Byte() = New Byte(50) {}
-            cmdACPString = Encoding.ASCII.GetBytes(Command)
+            Dim cmdACPString As Byte() = Encoding.ASCII.GetBytes(Command)
             networkStream.Write(cmdACPString, 0, Command.Length)
         End If
         Return True
@@ -219,13 +215,11 @@ Public Class Telescope
                                 networkStream = tcpClient.GetStream
                                 tcpClient.ReceiveTimeout = APipPurgeTimeout
                                 Try
-                                    Dim ReturnStr As String = ""
                                     ' With the 200 ms timeout, this Read either returns
                                     ' whatever the link already holds or times out. The empty
                                     ' Catch discards the timeout, so a quiet link still
                                     ' connects.
                                     NumBytesRead = networkStream.Read(MountRec, 0, MountRec.Length) ' Purge
-                                    ReturnStr = Encoding.ASCII.GetString(MountRec, 0, NumBytesRead)
                                 Catch
                                 End Try
                                 tcpClient.ReceiveTimeout = comPortTimeout ' Revert IP port Rec to normal non blocking
@@ -276,9 +270,8 @@ Public Class Telescope
 
     Public ReadOnly Property Description As String Implements ITelescopeV3.Description
         Get
-            Dim strdvr As String = driverDescription
-            TL.LogMessage("Description Get", strdvr)
-            Return strdvr
+            TL.LogMessage("Description Get", driverDescription)
+            Return driverDescription
         End Get
     End Property
 
@@ -1224,13 +1217,10 @@ Public Class Telescope
 
     Public Property Tracking As Boolean Implements ITelescopeV3.Tracking
         Get
-            Dim ReturnValue As Boolean
-
             ' The state is the last one this instance set, not read from the mount. Before any
             ' Tracking or TrackingRate call it reports True.
-            ReturnValue = TrackingState
-            TL.LogMessage("Tracking", "Get - " & ReturnValue.ToString())
-            Return ReturnValue
+            TL.LogMessage("Tracking", "Get - " & TrackingState.ToString())
+            Return TrackingState
         End Get
         Set(value As Boolean)
 
@@ -1356,7 +1346,6 @@ Public Class Telescope
     ''' </summary>
     Function GetTheResponseTerminated(ByVal Term As String) ' Reads from an ethernet network stream
         Dim ReturnStr As String = ""
-        Dim ret As String
 
         Dim Termination As String = Term ' Initialse termination character(s) e.g. # or *
         If APCP4 Then Termination = vbLf ' e.g. LineFeed
@@ -1366,15 +1355,14 @@ Public Class Telescope
             NumBytesRead = networkStream.Read(MountRec, 0, MountRec.Length)
             If NumBytesRead = 0 Then Throw New IO.IOException("The mount closed the connection")
             ReturnStr = ReturnStr & Encoding.ASCII.GetString(MountRec, 0, NumBytesRead)
-        Loop While Right(ReturnStr, CInt("1")) <> Termination
+        Loop While Right(ReturnStr, 1) <> Termination
         If APCP4 Then ReturnStr = Mid(ReturnStr, 1, ReturnStr.Length - 1) ' Remove the LineFeed terminator
-        ret = ReturnStr
         ' Replace removes every "Y1" in the reply, not only the leading one. The loop repeats
         ' only while the result still starts with "Y1".
-        While Mid(ret, 1, 2) = "Y1"
-            ret = ret.Replace("Y1", "") ' Remove the Y1 strings inserted by ACP
+        While Mid(ReturnStr, 1, 2) = "Y1"
+            ReturnStr = ReturnStr.Replace("Y1", "") ' Remove the Y1 strings inserted by ACP
         End While
-        Return ret
+        Return ReturnStr
     End Function
 
     ''' <summary>
