@@ -714,17 +714,17 @@ Public Class Telescope
     Public Sub MoveAxis(ByVal Axis As TelescopeAxes, ByVal Rate As Double) Implements ITelescopeV3.MoveAxis
         ' slew at Rate of axis with 200 speeds to go)
         Dim MovingRate As Double
-        Dim ItempString, Command As String
+        Dim sMovingRate, Command As String
 
         Try
             TL.LogMessage("MoveAxis", "Axis=" & Axis & " Rate=" & Rate)
             If Rate <> 0 Then       ' Start the move
                 MovingRate = System.Math.Abs(Rate) / Sid_Deg_Sec
-                ItempString = Format(MovingRate, "000.00")
+                sMovingRate = Format(MovingRate, "000.00")
 
                 ' The match is on text rounded to two decimals, so 0.499 times the rate
                 ' formats as "000.50" and still picks ":RG1#".
-                Select Case ItempString   ' Ensure closest rate is used 0.5x has no effect
+                Select Case sMovingRate   ' Ensure closest rate is used 0.5x has no effect
                     Case "000.25" : CommandBlind(":RG0#") : GuideRate = MovingRate * Sid_Deg_Sec
                     Case "000.50" : CommandBlind(":RG1#") : GuideRate = MovingRate * Sid_Deg_Sec
                     Case "001.00" : CommandBlind(":RG2#") : GuideRate = MovingRate * Sid_Deg_Sec
