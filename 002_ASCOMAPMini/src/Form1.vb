@@ -87,10 +87,10 @@ Public Class Form1
         Catch ex As Exception
             RichTextBoxCmds.SelectedText = NL & "DriverVersion = Not Returned"
         End Try
-        Dim DummyName As String
+        Dim driverName As String
         Try
-            DummyName = driver.Name
-            RichTextBoxCmds.SelectedText = NL & "Name = " & DummyName
+            driverName = driver.Name
+            RichTextBoxCmds.SelectedText = NL & "Name = " & driverName
         Catch ex As Exception
             RichTextBoxCmds.SelectedText = NL & "Name = Not Returned"
         End Try
@@ -247,33 +247,33 @@ Public Class Form1
 
     Private Sub Button2_Click(sender As System.Object, e As System.EventArgs) Handles Button2.Click
         '----------------------------------------------------------------------------------------------------
-        Dim va As Double = 0.004166666665
+        Dim Sid_Deg_Sec As Double = 0.004166666665
         Try
             RichTextBoxCmds.SelectedText = NL & "Move Axis 0.1x"
-            driver.MoveAxis(DeviceInterface.TelescopeAxes.axisPrimary, 0.1 * va)
+            driver.MoveAxis(DeviceInterface.TelescopeAxes.axisPrimary, 0.1 * Sid_Deg_Sec)
             ' Sleep blocks the UI thread, so the form freezes for about 4 seconds while each
             ' rate runs for half a second.
             Threading.Thread.Sleep(500)
             RichTextBoxCmds.SelectedText = NL & "Move Axis 0.25x"
-            driver.MoveAxis(DeviceInterface.TelescopeAxes.axisPrimary, 0.25 * va)
+            driver.MoveAxis(DeviceInterface.TelescopeAxes.axisPrimary, 0.25 * Sid_Deg_Sec)
             Threading.Thread.Sleep(500)
             RichTextBoxCmds.SelectedText = NL & "Move Axis 0.5x"
-            driver.MoveAxis(DeviceInterface.TelescopeAxes.axisPrimary, 0.5 * va)
+            driver.MoveAxis(DeviceInterface.TelescopeAxes.axisPrimary, 0.5 * Sid_Deg_Sec)
             Threading.Thread.Sleep(500)
             RichTextBoxCmds.SelectedText = NL & "Move Axis 1x"
-            driver.MoveAxis(DeviceInterface.TelescopeAxes.axisPrimary, 1.0 * va)
+            driver.MoveAxis(DeviceInterface.TelescopeAxes.axisPrimary, 1.0 * Sid_Deg_Sec)
             Threading.Thread.Sleep(500)
             RichTextBoxCmds.SelectedText = NL & "Move Axis 12x"
-            driver.MoveAxis(DeviceInterface.TelescopeAxes.axisPrimary, 12.0 * va)
+            driver.MoveAxis(DeviceInterface.TelescopeAxes.axisPrimary, 12.0 * Sid_Deg_Sec)
             Threading.Thread.Sleep(500)
             RichTextBoxCmds.SelectedText = NL & "Move Axis 64x"
-            driver.MoveAxis(DeviceInterface.TelescopeAxes.axisPrimary, 64.0 * va)
+            driver.MoveAxis(DeviceInterface.TelescopeAxes.axisPrimary, 64.0 * Sid_Deg_Sec)
             Threading.Thread.Sleep(500)
             RichTextBoxCmds.SelectedText = NL & "Move Axis 600x"
-            driver.MoveAxis(DeviceInterface.TelescopeAxes.axisPrimary, 600.0 * va)
+            driver.MoveAxis(DeviceInterface.TelescopeAxes.axisPrimary, 600.0 * Sid_Deg_Sec)
             Threading.Thread.Sleep(500)
             RichTextBoxCmds.SelectedText = NL & "Move Axis 30x"
-            driver.MoveAxis(DeviceInterface.TelescopeAxes.axisPrimary, 30 * va)
+            driver.MoveAxis(DeviceInterface.TelescopeAxes.axisPrimary, 30 * Sid_Deg_Sec)
             Threading.Thread.Sleep(500)
             RichTextBoxCmds.SelectedText = NL & "Move Axis Stop"
             driver.MoveAxis(DeviceInterface.TelescopeAxes.axisPrimary, 0)
@@ -316,7 +316,6 @@ Public Class Form1
         Dim i As Integer
         Try
             rr = driver.TrackingRates
-            i = 1
             For i = 1 To rr.Count
                 RichTextBoxCmds.SelectedText = NL & rr.Item(i)
             Next
