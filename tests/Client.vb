@@ -4,8 +4,8 @@ Imports ASCOM.AP_Mini
 Imports ASCOM.AP_Mini_v2
 Imports Xunit
 
-''' <summary>The client's jobs through Form1 itself, with the driver registered and a mount stand-in running.</summary>
-Public Class ClientJobs
+''' <summary>The client's buttons through Form1 itself, with the driver registered and a mount stand-in running.</summary>
+Public Class ClientTests
     Implements IDisposable
 
     Private Const Chooser As String = "ASCOM Telescope Chooser"

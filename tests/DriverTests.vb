@@ -4,8 +4,8 @@ Imports ASCOM
 Imports ASCOM.DeviceInterface
 Imports Xunit
 
-''' <summary>Each driver job through Telescope, created as a client creates it, against the mount stand-in.</summary>
-Public Class DriverJobs
+''' <summary>The driver's members through Telescope, created as a client creates it, against the mount stand-in.</summary>
+Public Class DriverTests
     Private mount As Mount
 
     <Fact>
